@@ -82,6 +82,81 @@ Public Class Diff3DCal4
         mb = Ndim * (mb + 1)
     End Sub
 
+    Private Sub AxisValueTreat(ByVal xwork() As Single, ByVal ywork() As Single, ByVal zwork() As Single)
+        '--------------------------------------------------------------------------------
+        ' 【機能】座標値を保存し、並べ替え用に座標を丸める（同一平面の節点を同じ値にする）
+        ' 【引数】xwork, ywork, zwork  （ /O) 元の座標値
+        '--------------------------------------------------------------------------------
+        Dim i As Integer
+        Dim rmax As Double
+
+        rmax = 0
+        For i = 1 To Npoint
+            xwork(i) = Xdata(i) : ywork(i) = Ydata(i) : zwork(i) = Zdata(i)
+            rmax = Max(rmax, Max(Abs(Xdata(i)), Max(Abs(Ydata(i)), Abs(Zdata(i)))))
+        Next i
+        If rmax = 0 Then Exit Sub
+        rmax = rmax * 0.000001
+        For i = 1 To Npoint
+            Xdata(i) = Round(Xdata(i) / rmax) * rmax
+            Ydata(i) = Round(Ydata(i) / rmax) * rmax
+            Zdata(i) = Round(Zdata(i) / rmax) * rmax
+        Next i
+    End Sub
+
+    Private Sub BandWidth2(ByRef mb As Integer, ByVal order() As Integer)
+        '--------------------------------------------------------------------------------
+        ' 【機能】節点の計算順位 order によるバンド幅
+        ' 【引数】mb     （O) バンド幅
+        '         order  （I ) 節点番号に対する計算順位
+        '--------------------------------------------------------------------------------
+        Dim k, m1, m2, ke As Integer
+
+        mb = 0
+        For k = 1 To Nelem
+            For m1 = 1 To 19
+                For m2 = m1 + 1 To 20
+                    ke = Abs(order(NNelem(k, m1)) - order(NNelem(k, m2)))
+                    If ke > mb Then mb = ke
+                Next m2
+            Next m1
+        Next k
+        mb = Ndim * (mb + 1)
+    End Sub
+
+    Private Sub PnumImproveNew(ByRef bandw As Integer, ByVal bandw1 As Integer, _
+                               ByVal xwork() As Single, ByVal ywork() As Single, ByVal zwork() As Single)
+        '--------------------------------------------------------------------------------
+        ' 【機能】X, Y, Z 座標順の節点並べ替えのうちバンド幅が最小のものを Kcomp, KRcomp とする
+        ' 【引数】bandw  （O) 並べ替え後のバンド幅
+        '         bandw1 （I ) 並べ替え前のバンド幅
+        '         xwork, ywork, zwork  （I ) 元の座標値
+        '--------------------------------------------------------------------------------
+        Dim i, kind, mb As Integer
+        Dim best(Npoint) As Integer
+
+        bandw = bandw1
+        For i = 1 To Npoint
+            best(i) = Kcomp(i)
+        Next i
+        For kind = 1 To 3
+            Call ShellSort(kind)
+            Call BandWidth2(mb, Kcomp)
+            If mb < bandw Then
+                bandw = mb
+                For i = 1 To Npoint
+                    best(i) = Kcomp(i)
+                Next i
+            End If
+        Next kind
+        For i = 1 To Npoint
+            Kcomp(i) = best(i)
+            KRcomp(best(i)) = i
+            Xdata(i) = xwork(i) : Ydata(i) = ywork(i) : Zdata(i) = zwork(i)
+        Next i
+        SwK.WriteLine("節点並べ替え前のバンド幅," & Str(bandw1) & ",並べ替え後のバンド幅," & Str(bandw))
+    End Sub
+
     Private Sub Debug1(ByVal ie As Integer)
         '--------------------------------------------------------------------------------
         '【機能】デバッグデータファイルを出力する（ベクトル変数値）

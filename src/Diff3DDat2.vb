@@ -1,0 +1,3 @@
+Public Class Diff3DDat2
+
+End Class

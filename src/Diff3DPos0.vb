@@ -1,0 +1,3 @@
+Public Class Diff3DPos0
+
+End Class

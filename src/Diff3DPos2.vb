@@ -1,0 +1,3 @@
+Public Class Diff3DPos2
+
+End Class

@@ -1,0 +1,3 @@
+Public Class Diff3DPos3
+
+End Class

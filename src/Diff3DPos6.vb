@@ -1,0 +1,3 @@
+Public Class Diff3DPos6
+
+End Class
