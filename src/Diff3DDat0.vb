@@ -104,6 +104,11 @@ Public Class Diff3DDat0
         Label3.Text = s
         Button2.Enabled = (Fm <> "") : Button3.Enabled = (Fm <> "")
         Button4.Enabled = (Fm <> "") : Button5.Enabled = (Fm <> "")
+        'モデルの外表面の輪郭
+        If Npoint > 0 Then
+            Call Elem3DPrep()
+            PictureBox1.Image = PlotImage(PictureBox1.ClientSize.Width, PictureBox1.ClientSize.Height, 0, "")
+        End If
     End Sub
 
     Private Sub PostOpen(ByVal kind As Integer)
