@@ -10,7 +10,7 @@ Public Class Diff3DDat1F
         Dim VfixPb(Diff3DCom.NboundPVb, Diff3DCom.NdimV) As Single
 
         For Jos = 1 To Diff3DCom.NboundPVb
-            NrestPb(Jos) = Diff3DCom.NrestP(Jos)
+            NrestPb(Jos) = Diff3DCom.NrestPV(Jos)
             For Jf = 1 To Diff3DCom.NdimV
                 JfixPb(Jos, Jf) = Diff3DCom.JfixP(Jos, Jf)
                 VfixPb(Jos, Jf) = Diff3DCom.VfixP(Jos, Jf)

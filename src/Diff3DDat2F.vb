@@ -29,7 +29,6 @@ Public Class Diff3DDat2F
             dr(j) = Str(Accel(j))
         Next
         Dt.Rows.Add(dr)
-        Dtx.Columns.Clear()
         Dtx = Dt
         DataGrid1.DataSource = Dtx
     End Sub
@@ -205,7 +204,6 @@ Public Class Diff3DDat2F
             Next
             Dt.Rows.Add(dr)
         Next
-        Dtx.Columns.Clear()
         Dtx = Dt
         DataGrid1.DataSource = Dtx
         DataGrid1.FirstDisplayedScrollingRowIndex = Inum
@@ -644,7 +642,7 @@ Public Class Diff3DDat2F
             For ii = 1 To NboundPV
                 ' Fixed values are written into Vinit before display. Restrained nodes therefore
                 ' show their fixed values, which overwrite any initial value entered for them.
-                if1 = NrestP(ii)
+                if1 = NrestPV(ii)
                 For j = 1 To NdimV
                     If JfixP(ii, j) <> 0 Then
                         Vinit(if1, j) = VfixP(ii, j)
@@ -683,7 +681,6 @@ Public Class Diff3DDat2F
             Next
             Dt.Rows.Add(dr)
         Next
-        Dtx.Columns.Clear()
         Dtx = Dt
         DataGrid1.DataSource = Dtx
         ' The scroll position is restored from Inum and Jnum, and both must lie inside the new
