@@ -101,7 +101,7 @@ Public Class Diff3DDat0
         s = "節点数" & Str(Npoint) & "  要素数" & Str(Nelem)
         s = s & "  " & If(Mstat = 0, "定常", "非定常") & If(KindFmove = 0, "拡散", "移流拡散")
         s = s & "  濃度固定節点" & Str(NboundP) & "  濃度固定面" & Str(NboundS)
-        Label3.Text = s
+        Label3.Text = If(Fm = "", "", s)
         Button2.Enabled = (Fm <> "") : Button3.Enabled = (Fm <> "")
         Button4.Enabled = (Fm <> "") : Button5.Enabled = (Fm <> "")
         'モデルの外表面の輪郭
