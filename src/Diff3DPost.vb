@@ -150,12 +150,13 @@ Public Class Diff3DPost
                 ' The line must have at least 4 comma fields.
                 Nout = CInt(sPart(3))
             Else
-                ' Fields 1 and 3 of this line give the two totals that set Nout.
+                ' Fields 1 and 3 of this line (Ncycle, Idcycle) give Nout, the output cycles after
+                ' time 0: Ncycle / Idcycle rounded up.
                 s = nFile.ReadLine()
                 sPart = s.Split(","c)
                 NbeTotal = CInt(sPart(1))
                 NbbTotal = CInt(sPart(3))
-                Nout = NbeTotal / NbbTotal
+                Nout = NbeTotal \ NbbTotal
                 If (NbeTotal Mod NbbTotal > 0) Then
                     Nout = Nout + 1
                 End If
