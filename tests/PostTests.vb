@@ -29,7 +29,7 @@ Public Class PostTests
     End Function
 
     ''' <summary>画面の「設定」ボタンを押す（kind 3：端数処理、4：主要値表示）。端数処理の写しは target</summary>
-    Private Shared Function Post(ByVal kind As Integer, ByVal fmx As String, ByVal fyx As String, Optional ByVal target As String = "") As Diff3DPost
+    Private Shared Sub Post(ByVal kind As Integer, ByVal fmx As String, ByVal fyx As String, Optional ByVal target As String = "")
         KindPost = kind
         Dim f As New Diff3DPost
         f.Show()
@@ -42,8 +42,7 @@ Public Class PostTests
         Finally
             t.Stop()
         End Try
-        Return f
-    End Function
+    End Sub
 
     ''' <summary>
     ''' 写しは元と同じ行数で、数値のない行はそのまま、数値の欄は expect の同じ欄の値、文字の欄は同じ文字
@@ -68,7 +67,7 @@ Public Class PostTests
     End Sub
 
     ''' <summary>10 進の値 v を小数点以下 n 桁（n &lt; 0 は 10^-n の倍数）に四捨五入した値の文字列</summary>
-    Private Shared Function Rnd(ByVal v As Decimal, ByVal n As Integer) As String
+    Private Shared Function RoundText(ByVal v As Decimal, ByVal n As Integer) As String
         If n >= 0 Then Return Str(CSng(Math.Round(v, n, MidpointRounding.AwayFromZero)))
         Dim p As Decimal = CDec(10 ^ -n)
         Return Str(CSng(Math.Round(v / p, MidpointRounding.AwayFromZero) * p))
@@ -76,7 +75,7 @@ Public Class PostTests
 
     ''' <summary>各行の数値の欄を小数点以下 n 桁に丸めた行</summary>
     Private Shared Function RoundAll(ByVal lines() As String, ByVal n As Integer) As String()
-        Return Array.ConvertAll(lines, Function(s) String.Join(",", Array.ConvertAll(s.Split(","c), Function(x) If(IsNumeric(x), Rnd(CDec(Val(x)), n), x))))
+        Return Array.ConvertAll(lines, Function(s) String.Join(",", Array.ConvertAll(s.Split(","c), Function(x) If(IsNumeric(x), RoundText(CDec(Val(x)), n), x))))
     End Function
 
     ''' <summary>拡散の結果の写しは、どの数値も濃度の最大値の百万分の一の桁まで（最大値 1 は小数点以下 6 桁、.9999999 は 7 桁）</summary>
@@ -162,7 +161,7 @@ Public Class PostTests
         Dim s As String
         'グループの最大値から桁（99 は丸めない）：流速 2.5 → 6、圧力 0、A 3.2E+07 → 10 の倍数、B .0011 → 9（非ニュートン流のみ）、C 45.6 → 5、濃度 .3333333 → 7
         Dim nU As Integer = 6, nB As Integer = If(mstat = 0, 99, 9)
-        Dim V As Func(Of Single, Integer, String) = Function(x, n) If(rounded And n <> 99, Rnd(CDec(Val(Str(x))), n), Str(x))
+        Dim V As Func(Of Single, Integer, String) = Function(x, n) If(rounded And n <> 99, RoundText(CDec(Val(Str(x))), n), Str(x))
         Dim Faces As Action(Of Integer) =
             Sub(t)
                 r.Add("＊＊ 要素面の流出入量の出力 ＊＊") : r.Add("要素番号、面番号、面積、向き、流量")
