@@ -10,7 +10,6 @@ Public Class Diff3DDat0
     ''' </summary>
     Friend Shared Sub BatchRun(ByVal args As IList(Of String))
         Dim i As Integer
-        Dim s As String = ""
         Dim solver As String = UCase(args(0))
 
         If (solver <> "ICCG" And solver <> "BAND") Or args.Count < 2 Then
@@ -20,10 +19,7 @@ Public Class Diff3DDat0
         End If
         KindBatch = 1
         For i = 1 To args.Count - 1
-            Fm = Path.GetFullPath(args(i))
-            DirOpen = Path.GetDirectoryName(Fm) & Path.DirectorySeparatorChar
-            FileName(Fm, s)
-            Fy = s & ".rep"
+            Call FilesSet(Path.GetFullPath(args(i)))
             Call DfileInputU(Fm)
             Kfinish = 0
             If solver = "ICCG" Then
@@ -44,20 +40,27 @@ Public Class Diff3DDat0
     End Sub
 
     ''' <summary>
+    ''' 入力データファイル Fm、そのフォルダ DirOpen、計算結果ファイル Fy（拡張子 .rep）を設定する
+    ''' </summary>
+    Friend Shared Sub FilesSet(ByVal fxx As String)
+        Dim s As String = ""
+        Fm = fxx
+        DirOpen = Path.GetDirectoryName(Fm) & Path.DirectorySeparatorChar
+        FileName(Fm, s)
+        Fy = s & ".rep"
+    End Sub
+
+    ''' <summary>
     ''' 入力データファイルを読み込み、Fm, DirOpen, Fy を設定する
     ''' </summary>
     Friend Sub DataOpen(ByVal fxx As String)
-        Dim s As String = ""
         Try
             Call DfileInputU(fxx)
         Catch ex As Exception
             MsgBox("入力データファイルを読み込めません！", vbOKOnly, "ファイルエラー")
             Exit Sub
         End Try
-        Fm = fxx
-        DirOpen = Path.GetDirectoryName(Fm) & Path.DirectorySeparatorChar
-        FileName(Fm, s)
-        Fy = s & ".rep"
+        Call FilesSet(fxx)
         Call DataDisp()
     End Sub
 
@@ -77,7 +80,6 @@ Public Class Diff3DDat0
     End Function
 
     Private Sub DataSaveTreat()
-        Dim s As String = ""
         KfileOK = 0
         SaveFileDialog1.Filter = "すべてのファイル(*.*)|*.*|データファイル(*.dat)|*.dat"
         SaveFileDialog1.FilterIndex = 2
@@ -85,11 +87,8 @@ Public Class Diff3DDat0
         SaveFileDialog1.OverwritePrompt = True
         SaveFileDialog1.ShowDialog()
         If KfileOK > 0 Then
-            Fm = SaveFileDialog1.FileName
+            Call FilesSet(SaveFileDialog1.FileName)
             Call DfileOutputU(Fm)
-            DirOpen = Path.GetDirectoryName(Fm) & Path.DirectorySeparatorChar
-            FileName(Fm, s)
-            Fy = s & ".rep"
             Call DataDisp()
         End If
     End Sub

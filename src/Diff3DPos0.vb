@@ -2,13 +2,7 @@ Public Class Diff3DPos0
     '非定常流れベクトル図：指定した時間メッシュ番号の出力の流速を節点ごとの矢印で描く
 
     Private Sub VectorDisp()
-        Dim sr As New IO.StreamReader(Fy)
-        Dim stime As String = ""
-        Dim k As Integer
-        For k = 0 To Ktime
-            Call OutputNext(sr, k, stime)
-        Next
-        sr.Close()
+        Dim stime As String = OutputRead(Ktime)
         Dim old As Image = PictureBox1.Image
         PictureBox1.Image = PlotImage(PictureBox1.ClientSize.Width, PictureBox1.ClientSize.Height, 2, stime)
         If old IsNot Nothing Then old.Dispose()

@@ -2,13 +2,7 @@ Public Class Diff3DPos2
     '等濃度線図：Diff3DPos1 で設定した出力の濃度を外表面に描く
 
     Private Sub Diff3DPos2_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim sr As New IO.StreamReader(Fy)
-        Dim stime As String = ""
-        Dim k As Integer
-        For k = 0 To OutputNo()
-            If Not OutputNext(sr, k, stime) Then Exit For
-        Next
-        sr.Close()
+        Dim stime As String = OutputRead(OutputNo())
         PictureBox1.Image = PlotImage(PictureBox1.ClientSize.Width, PictureBox1.ClientSize.Height, 1, stime)
     End Sub
 

@@ -16,9 +16,7 @@ Module TestUtil
 
     ''' <summary>例題を読み込み、Fm, DirOpen, Fy を画面と同じように設定する</summary>
     Public Sub LoadExample(ByVal name As String)
-        Fm = CopyExample(name)
-        DirOpen = Path.GetDirectoryName(Fm) & Path.DirectorySeparatorChar
-        Fy = Path.ChangeExtension(Fm, ".rep")
+        Diff3DDat0.FilesSet(CopyExample(name))
         DfileInputU(Fm)
     End Sub
 
@@ -41,6 +39,16 @@ Module TestUtil
             End If
         Next
         Return Nothing
+    End Function
+
+    ''' <summary>
+    ''' 前の画面のボタンで開かれた型 T の画面のうち最後のもの（Load の中で閉じた画面は Mono では閉じた後も
+    ''' 一覧に残るので除く）
+    ''' </summary>
+    Public Function Opened(Of T As Form)() As T
+        For Each f As Form In Application.OpenForms
+            If TypeOf f Is T AndAlso Not f.IsDisposed Then Opened = DirectCast(f, T)
+        Next
     End Function
 
     ''' <summary>画面の非公開メソッドを呼ぶ（ボタンのハンドラーなど）</summary>
