@@ -12,14 +12,6 @@ Public Class DataScreenTests
         Next
     End Sub
 
-    '前の画面のボタンで開かれた画面（Load の中で閉じた画面は Mono では閉じた後も一覧に残る）
-    Private Shared Function Opened(Of T As Form)() As T
-        For Each f As Form In Application.OpenForms
-            If TypeOf f Is T AndAlso Not f.IsDisposed Then Return DirectCast(f, T)
-        Next
-        Return Nothing
-    End Function
-
     '表のセルへの入力
     Private Shared Sub Enter(ByVal g As DataGridView, ByVal row As Integer, ByVal col As Integer, ByVal v As String)
         g.Item(col, row).Value = v

@@ -21,12 +21,6 @@ Public Class PlotTests
         Next
     End Sub
 
-    Private Shared Function Opened(Of T As Form)() As T
-        For Each f As Form In Application.OpenForms
-            If TypeOf f Is T Then Opened = DirectCast(f, T)
-        Next
-    End Function
-
     '結果ファイル Fy を開く図の画面：Diff3DPost の「設定」（等濃度線図ではさらに Diff3DPos1 の「設定」）
     Private Shared Function PostOpen(ByVal kind As Integer) As Diff3DPos1
         KindPost = kind
