@@ -20,7 +20,13 @@ Public Class Diff3DDat0
         KindBatch = 1
         For i = 1 To args.Count - 1
             Call FilesSet(Path.GetFullPath(args(i)))
-            Call DfileInputU(Fm)
+            Try
+                Call DfileInputU(Fm)
+            Catch ex As Exception
+                Console.Error.WriteLine(Fm & " : 入力データファイルを読み込めません！")
+                Environment.ExitCode = 1
+                Exit For
+            End Try
             Kfinish = 0
             If solver = "ICCG" Then
                 Dim cal As New Diff3DCal3
@@ -58,6 +64,8 @@ Public Class Diff3DDat0
             Call DfileInputU(fxx)
         Catch ex As Exception
             MsgBox("入力データファイルを読み込めません！", vbOKOnly, "ファイルエラー")
+            '前に開いていたファイルを読み直す
+            If Fm <> "" Then Call DfileInputU(Fm)
             Exit Sub
         End Try
         Call FilesSet(fxx)

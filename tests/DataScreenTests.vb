@@ -22,6 +22,16 @@ Public Class DataScreenTests
         CallPrivate(f, "DataGrid1_KeyDown", f, New KeyEventArgs(Keys.Enter))
     End Sub
 
+    '最後に開いた画面が owner 以外のダイアログなら既定のボタンを押すタイマー
+    Private Shared Function Answer(ByVal owner As Form) As Timer
+        Answer = New Timer With {.Interval = 200}
+        AddHandler Answer.Tick, Sub()
+                                    Dim f As Form = Application.OpenForms(Application.OpenForms.Count - 1)
+                                    If f IsNot owner AndAlso f.AcceptButton IsNot Nothing Then f.AcceptButton.PerformClick()
+                                End Sub
+        Answer.Start()
+    End Function
+
     <Test>
     Public Sub DiffusionPathIsSavedAndUsedByTheSolver()
         LoadExample("box_steady.dat")
@@ -193,19 +203,35 @@ Public Class DataScreenTests
         f2.Show()
         '初期値の表へ進み、ファイル選択と時間メッシュ指定（既定値は最後のメッシュ）は OK で答える
         CallPrivate(f2, "Button1_Click")
-        Dim answer As New Timer With {.Interval = 200}
-        AddHandler answer.Tick, Sub()
-                                    Dim f As Form = Application.OpenForms(Application.OpenForms.Count - 1)
-                                    If f IsNot f2 AndAlso f.AcceptButton IsNot Nothing Then f.AcceptButton.PerformClick()
-                                End Sub
-        answer.Start()
+        Dim t As Timer = Answer(f2)
         CallPrivate(f2, "Button4_Click")
-        answer.Stop()
+        t.Stop()
         Assert.That(Vinit(3, 1), Iz.EqualTo(2.0F))
         Assert.That(Vinit(5, 4), Iz.EqualTo(7.0F))
         Assert.That(Vinit(9, 4), Iz.EqualTo(100.0F), "固定節点は固定値")
         Assert.That(Val(f2.DataGrid1.Item(4, 8).Value), Iz.EqualTo(100))
         Assert.That(KdataChange, Iz.EqualTo(1))
+    End Sub
+
+    <Test>
+    Public Sub UnreadableFileKeepsTheFileOpenedBefore()
+        Dim a As String = CopyExample("box_steady.dat")
+        Dim cut As String = CopyExample("box_unsteady.dat")
+        Dim lines() As String = File.ReadAllLines(cut)
+        ReDim Preserve lines(29)
+        File.WriteAllLines(cut, lines)
+        Dim dat0 As New Diff3DDat0
+        dat0.Show()
+        dat0.DataOpen(a)
+        Dim title0 As String = Title
+        Dim x0 As Single = Xdata(Npoint)
+        'メッセージ「入力データファイルを読み込めません！」は OK で答える
+        Dim t As Timer = Answer(dat0)
+        dat0.DataOpen(cut)
+        t.Stop()
+        Assert.That(Fm, Iz.EqualTo(a))
+        Assert.That(New Object() {Title, Mstat, Xdata(Npoint)}, Iz.EqualTo(New Object() {title0, 0, x0}))
+        StringAssert.Contains(a, dat0.Label1.Text)
     End Sub
 
 End Class

@@ -82,4 +82,17 @@ Public Class SolverTests
         Assert.That(ConcTable(Path.ChangeExtension(b, ".rep"), 10)(5), Iz.EqualTo(0.5).Within(0.001))
     End Sub
 
+    <Test>
+    Public Sub BatchRunStopsAtAFileItCannotRead()
+        Dim a As String = CopyExample("box_steady.dat")
+        Try
+            Diff3DDat0.BatchRun(New String() {"ICCG", Path.ChangeExtension(a, ".none.dat"), a})
+            Assert.That(Environment.ExitCode, Iz.EqualTo(1))
+        Finally
+            Environment.ExitCode = 0
+        End Try
+        Assert.That(KindBatch, Iz.EqualTo(0))
+        Assert.That(File.Exists(Path.ChangeExtension(a, ".rep")), Iz.False)
+    End Sub
+
 End Class
