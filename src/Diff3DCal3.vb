@@ -373,11 +373,12 @@ Public Class Diff3DCal3 'SOR反復法(ICCG反復法)
             Next
             irp = Krowpos(i + 1) - 1
             Rld(irp) = Tk(irp) - dcg1
-            ' Only an exact zero pivot is caught. End stops the whole application at once, and
-            ' nothing more is written to the result file.
+            ' Only an exact zero pivot is caught. The result file is closed as it stands, and End
+            ' stops the whole application at once.
             If Rld(irp) = 0.0R Then
                 text1 = "ソルバー計算で0割算が生じました！"
                 MsgBox(text1, MsgBoxStyle.OkOnly, "計算エラー")
+                SwK.Close()
                 End
             Else
                 Dd(i) = 1.0R / Rld(irp)
@@ -519,6 +520,7 @@ LINE2100:
         If konv = 0 Then
             text1 = "ソルバー計算が収束しません！"
             MsgBox(text1, , "計算エラー")
+            SwK.Close()
             End
         End If
 
@@ -528,6 +530,8 @@ LINE2100:
         Next
 
         gra.Dispose()
+        Fon.Dispose()
+        Bru.Dispose()
     End Sub
 
     '＊＊＊ 実数型などの初期設定処理 ＊＊＊
@@ -661,11 +665,14 @@ LINE2100:
         ' The end of the run divides FreeMemoryGet by 1000 to report MB, and multiplying by 1000
         ' here gives the same unit as control.
         control = 20.0 * NumEff * 1.05
+        ' An unsteady run also holds Rkc and Rmc, two more Double arrays of NumEff entries.
+        If Mstat > 0 Then control = 36.0 * NumEff * 1.05
         If control > FW Then
             ' Rounds the need up to a tenth of a GB: 2.5e9 gives Int(25)+1 = 26, shown as 2.6.
             control = (Int(control / (100000 * 1000)) + 1) / 10
             text1 = "変数の数が大き過ぎるため、配列変数のメモリーが足りません！" & Chr(13) & Chr(10) & "反復法で必要な空きメモリー容量は約" & Str(control) & "ＧＢです。"
             MsgBox(text1, , "メモリー不足")
+            SwK.Close()
             End
         End If
 
@@ -782,6 +789,7 @@ LINE2100:
         If dj <= 0.0R Then
             text1 = "計算実行エラー"
             MsgBox("要素" & LTrim(Str(ie)) & "（ガウス点" & LTrim(Str(numg)) & "）でヤコビアン体積が負か０になりました。", MsgBoxStyle.OkOnly, text1)
+            SwK.Close()
             End
         Else
             For i = 1 To nel_nod
@@ -904,6 +912,7 @@ LINE2100:
         gra.Clear(Color.White)
         gra.DrawString(text, Fon, Brushes.Black, 1, 1)
         gra.Dispose()
+        Fon.Dispose()
     End Sub
 
     Private Sub ResFile1U()

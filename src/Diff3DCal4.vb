@@ -787,12 +787,13 @@ Public Class Diff3DCal4
         dets = dm1 + RJmat(1, 2) * RinvJ(2, 1)
         ' Determinant by expansion along the first row.
         dj = dets + RJmat(1, 3) * RinvJ(3, 1)
-        ' End terminates the whole application at once.
+        ' The result file is closed as it stands, and End terminates the whole application at once.
         If dj <= 0.0 Then           '行列式の値が負の場合は反転している可能性がある
             ansc = "計算実行エラー"
             ansc = "要素" & LTrim(Str(ie)) & "（ガウス点" & LTrim(Str(numg))
             ansc = ansc & "）でヤコビアン体積が負か０になりました。"
             MsgBox(ansc, , "計算実行エラー")
+            SwK.Close()
             End
         End If
 
@@ -889,12 +890,15 @@ Public Class Diff3DCal4
 
         '-- メモリーの不足を確認する
         fre = 1000 * FreeMemoryGet() : mem = 8.0 * mb * nx * 1.05
+        ' An unsteady run also allocates Rkc and Rmc, two more matrices of the same size.
+        If Mstat > 0 Then mem = 3 * mem
         If mem > fre Then
             mem = (Int(mem / 100000000) + 1) / 10
             messc = "変数の数が大き過ぎるため、配列変数のメモリーが足りません！"
             messc = messc & vbCrLf & "バンドマトリックス法で必要な空きメモリー容量は約"
             messc = messc & Str(mem) & "ＧＢです。"
             MsgBox(messc, , "メモリー不足")
+            SwK.Close()
             End
         End If
 
@@ -976,9 +980,11 @@ Public Class Diff3DCal4
         treq = timeperi * rmeshr / dtimer
         Call TimConv(timeS, treq)
         messaf = "残り " & timeS
+        Dim font1 As New System.Drawing.Font("ＭＳ ゴシック", 9)
         g.Clear(System.Drawing.Color.White)
-        g.DrawString(messaf, New System.Drawing.Font("ＭＳ ゴシック", 9), System.Drawing.Brushes.Black, 1, 1)
+        g.DrawString(messaf, font1, System.Drawing.Brushes.Black, 1, 1)
         g.Dispose()
+        font1.Dispose()
     End Sub
 
     Private Sub ResFile1U()
@@ -1308,6 +1314,8 @@ Public Class Diff3DCal4
         Next i
 
         g.Dispose()
+        font1.Dispose()
+        brush1.Dispose()
 
     End Sub
 
@@ -1351,6 +1359,8 @@ Public Class Diff3DCal4
 
         '-- 終了
         g.Dispose()
+        font1.Dispose()
+        brush1.Dispose()
 
     End Sub
 

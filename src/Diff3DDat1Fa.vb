@@ -267,8 +267,8 @@ Public Class Diff3DDat1Fa
         If S <> Rmyu Then
             KdataChange = 1
         End If
-        ' Avisc is read back only if the grid was touched. Kchange is set only by grid key or
-        ' mouse events.
+        ' Avisc is read back only if the grid was touched. Kchange is set by grid key or mouse
+        ' events and by the paste button.
         If Kvisc > 0 And Kchange > 0 Then
             Call VDatStore()
         End If
@@ -315,6 +315,8 @@ Public Class Diff3DDat1Fa
 
     Private Sub Button4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button4.Click
         Call PasteTreat()
+        KdataChange = 1
+        Kchange = 1
     End Sub
 
     Private Sub Button5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button5.Click

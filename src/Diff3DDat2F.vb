@@ -370,39 +370,44 @@ Public Class Diff3DDat2F
         Dim jx As Integer
         Dim sa() As String
         br = New StreamReader(fxx)
-        If ntimeb = 0 Then
-            '初期データからの読み込み
-            Do
-                s = br.ReadLine()
-                ' With ntimeb = 0 the first result block is read. Otherwise itime counts blocks
-                ' from 0, so itime = 2 reads the third block.
-                If s = "＊＊ 速度・圧力等の出力 ＊＊" Then Exit Do
-            Loop
-        Else
-            jx = 0
-            Do
-                s = br.ReadLine()
-                If s = "＊＊ 速度・圧力等の出力 ＊＊" Then
-                    If jx = itime Then Exit Do
-                    jx = jx + 1
-                End If
-            Loop
-        End If
-        '読み込み実行
-        s = br.ReadLine()
-        Select Case kind
-            Case 0 '初期データの読み込み
-                For i = 1 To Npoint
+        Try
+            If ntimeb = 0 Then
+                '初期データからの読み込み
+                Do
                     s = br.ReadLine()
-                    sa = s.Split(","c)
-                    For j = 1 To NdimV
-                        ' Field 0 of each line is not used. Fields 1 to NdimV are the components
-                        ' of node i, with one line per node in node order.
-                        Vinit(i, j) = CSng(sa(j))
+                    ' With ntimeb = 0 the first result block is read. Otherwise itime counts blocks
+                    ' from 0, so itime = 2 reads the third block.
+                    If s Is Nothing Then Throw New EndOfStreamException()
+                    If s = "＊＊ 速度・圧力等の出力 ＊＊" Then Exit Do
+                Loop
+            Else
+                jx = 0
+                Do
+                    s = br.ReadLine()
+                    If s Is Nothing Then Throw New EndOfStreamException()
+                    If s = "＊＊ 速度・圧力等の出力 ＊＊" Then
+                        If jx = itime Then Exit Do
+                        jx = jx + 1
+                    End If
+                Loop
+            End If
+            '読み込み実行
+            s = br.ReadLine()
+            Select Case kind
+                Case 0 '初期データの読み込み
+                    For i = 1 To Npoint
+                        s = br.ReadLine()
+                        sa = s.Split(","c)
+                        For j = 1 To NdimV
+                            ' Field 0 of each line is not used. Fields 1 to NdimV are the components
+                            ' of node i, with one line per node in node order.
+                            Vinit(i, j) = CSng(sa(j))
+                        Next
                     Next
-                Next
-        End Select
-        br.Close()
+            End Select
+        Finally
+            br.Close()
+        End Try
     End Sub
 
     Private Sub CfileSpecU(ByVal fxx As String, ByRef mstatb As Integer, ByRef ntimeb As Integer)
@@ -417,20 +422,23 @@ Public Class Diff3DDat2F
         Dim s As String
         Dim sa() As String
         br = New StreamReader(fxx)
-        ' Field 1 of the fourth line gives mstatb. When mstatb > 0, field 3 of the fifth line
-        ' gives the time mesh count. With mstatb = 0, ntimeb is left as the caller passed it.
-        s = br.ReadLine()
-        s = br.ReadLine()
-        s = br.ReadLine()
-        s = br.ReadLine()
-        sa = s.Split(","c)
-        mstatb = CInt(sa(1))
-        If mstatb > 0 Then
+        Try
+            ' Field 1 of the fourth line gives mstatb. When mstatb > 0, field 3 of the fifth line
+            ' gives the time mesh count. With mstatb = 0, ntimeb is left as the caller passed it.
+            s = br.ReadLine()
+            s = br.ReadLine()
+            s = br.ReadLine()
             s = br.ReadLine()
             sa = s.Split(","c)
-            ntimeb = CInt(sa(3))
-        End If
-        br.Close()
+            mstatb = CInt(sa(1))
+            If mstatb > 0 Then
+                s = br.ReadLine()
+                sa = s.Split(","c)
+                ntimeb = CInt(sa(3))
+            End If
+        Finally
+            br.Close()
+        End Try
     End Sub
 
     ''' <summary>
@@ -824,8 +832,8 @@ Public Class Diff3DDat2F
             s2 = s2 + ss
             Try
                 s4 = InputBox(s2, "一括コピー")
-                ' An empty answer, as from Cancel, returns at once without the redisplay below.
-                If s4 = "" Then Exit Sub
+                ' An empty answer, as from Cancel, ends the dialog as -1 does.
+                If s4 = "" Then Exit Do
                 n1 = CInt(Val(s4))
             Catch
                 Exit Do
@@ -834,7 +842,7 @@ Public Class Diff3DDat2F
             s2 = "次に、コピー先の開始" + s + "を入力してください。"
             Try
                 s4 = InputBox(s2, "一括コピー")
-                If s4 = "" Then Exit Sub
+                If s4 = "" Then Exit Do
                 n2 = CInt(Val(s4))
             Catch
                 Exit Do
@@ -842,7 +850,7 @@ Public Class Diff3DDat2F
             s2 = "最後に、コピー先の終了" + s + "を入力してください。"
             Try
                 s4 = InputBox(s2, "一括コピー")
-                If s4 = "" Then Exit Sub
+                If s4 = "" Then Exit Do
                 n3 = CInt(Val(s4))
             Catch
                 Exit Do
@@ -898,7 +906,8 @@ Public Class Diff3DDat2F
         Loop
         KdataChange = 1
         Kchange = 1
-        ' The display scrolls to the first target row.
+        ' The display scrolls to the first target row, or to the top when none was given.
+        If n2 < 1 Or n2 > mmax Then n2 = Math.Min(1, mmax)
         Inum = n2 - 1
         Jnum = DataGrid1.FirstDisplayedScrollingColumnIndex
         Select Case KStage
@@ -944,7 +953,12 @@ Public Class Diff3DDat2F
                 MsgBox("指定されたデータファイルが開けません！", , "オープンエラー")
                 Exit Sub
             End Try
-            Call CfileSpecU(fx, mstatb, ntimeb)
+            Try
+                Call CfileSpecU(fx, mstatb, ntimeb)
+            Catch
+                MsgBox("指定されたデータファイルを読み込めません！", , "データエラー")
+                Exit Sub
+            End Try
             If mstatb = 0 Then
                 'STEADY問題
                 ntimex = 0
@@ -956,15 +970,15 @@ Public Class Diff3DDat2F
                 Do
                     nprow = 0
                     Try
-                        ' The default answer is the last time mesh. A number above ntimeb is asked
-                        ' for again, and an empty answer cancels loading.
+                        ' The default answer is the last time mesh. A number above ntimeb or below 0
+                        ' is asked for again, and an empty answer cancels loading.
                         s1 = InputBox(s, "メッシュ指定", CStr(ntimex))
                         If s1 = "" Then Exit Sub
                         ntimex = CInt(Val(s1))
                     Catch
                         Exit Do
                     End Try
-                    If ntimex > ntimeb Then
+                    If ntimex > ntimeb Or ntimex < 0 Then
                         s = "指定の計算メッシュ番号がオーバーです！"
                         MsgBox(s, , "入力エラー")
                         nprow = 1
@@ -973,7 +987,14 @@ Public Class Diff3DDat2F
             End If
             ' kind 0 reads initial values into Vinit.
             Dim kdata As Integer = 0
-            Call CfileInputU(fx, kdata, ntimeb, ntimex)
+            Try
+                Call CfileInputU(fx, kdata, ntimeb, ntimex)
+            Catch
+                ' Values read before the fault are put back from the table as it is shown.
+                Call VinitStore()
+                MsgBox("指定されたデータファイルを読み込めません！", , "データエラー")
+                Exit Sub
+            End Try
             KdataChange = 1
             Kchange = 1
             Inum = 0

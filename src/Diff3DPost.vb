@@ -89,10 +89,16 @@ Public Class Diff3DPost
             s = "----------------------------------------"
             CalcRes = CalcRes & Cr & s
         End If
-        ' This block is read in every mode, with or without advection.
+        ' This block is read in every mode, with or without advection. A run that stopped before
+        ' its end did not write it.
         Do
             s = nFile.ReadLine()
-        Loop Until s = "＜最低・最高濃度データ＞"
+        Loop Until s = "＜最低・最高濃度データ＞" Or s Is Nothing
+        If s Is Nothing Then
+            nFile.Close()
+            MsgBox("結果データファイルを読み込めません！", vbOKOnly, "ファイルエラー")
+            Exit Sub
+        End If
         CalcRes = CalcRes & Cr & s
         For i = 1 To 3
             s = nFile.ReadLine()
@@ -232,7 +238,12 @@ Public Class Diff3DPost
         '
         Do
             s = nFile.ReadLine()
-        Loop Until s = "＜最低・最高濃度データ＞"
+        Loop Until s = "＜最低・最高濃度データ＞" Or s Is Nothing
+        If s Is Nothing Then
+            nFile.Close()
+            MsgBox("結果データファイルを読み込めません！", vbOKOnly, "ファイルエラー")
+            Exit Sub
+        End If
         ' The value is on the third line after the heading.
         s = nFile.ReadLine()
         s = nFile.ReadLine()
@@ -739,6 +750,7 @@ Public Class Diff3DPost
                     If (s.Split(","c)(1) <> "Diffusion3D") Then
                         s = "データファイルが違います！"
                         MsgBox(s, MsgBoxStyle.OkOnly, "データエラー")
+                        nFile.Close()
                         Exit Sub
                     End If
                     s = nFile.ReadLine()
@@ -762,6 +774,7 @@ Public Class Diff3DPost
                 End If
                 s = s + "データファイルが開けません！"
                 MsgBox(s, MsgBoxStyle.OkOnly, "オープンエラー")
+                If nFile IsNot Nothing Then nFile.Close()
                 Exit Sub
             End Try
         Next

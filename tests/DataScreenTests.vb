@@ -22,12 +22,17 @@ Public Class DataScreenTests
         CallPrivate(f, "DataGrid1_KeyDown", f, New KeyEventArgs(Keys.Enter))
     End Sub
 
-    '最後に開いた画面が owner 以外のダイアログなら既定のボタンを押すタイマー
-    Private Shared Function Answer(ByVal owner As Form) As Timer
+    '最後に開いた画面が owner 以外のダイアログなら既定のボタンを押すタイマー。入力欄のある画面には texts を順に入れる
+    Private Shared Function Answer(ByVal owner As Form, ParamArray texts() As String) As Timer
+        Dim n As Integer = 0
         Answer = New Timer With {.Interval = 200}
         AddHandler Answer.Tick, Sub()
                                     Dim f As Form = Application.OpenForms(Application.OpenForms.Count - 1)
-                                    If f IsNot owner AndAlso f.AcceptButton IsNot Nothing Then f.AcceptButton.PerformClick()
+                                    If f Is owner OrElse f.AcceptButton Is Nothing Then Exit Sub
+                                    For Each c As Control In f.Controls
+                                        If TypeOf c Is TextBox AndAlso n < texts.Length Then c.Text = texts(n) : n = n + 1
+                                    Next
+                                    f.AcceptButton.PerformClick()
                                 End Sub
         Answer.Start()
     End Function
@@ -211,6 +216,47 @@ Public Class DataScreenTests
         Assert.That(Vinit(9, 4), Iz.EqualTo(100.0F), "固定節点は固定値")
         Assert.That(Val(f2.DataGrid1.Item(4, 8).Value), Iz.EqualTo(100))
         Assert.That(KdataChange, Iz.EqualTo(1))
+        '負の時間メッシュ番号は問い直す
+        t = Answer(f2, "-1", "1")
+        CallPrivate(f2, "Button4_Click")
+        t.Stop()
+        Assert.That(Vinit(3, 1), Iz.EqualTo(1.0F))
+        '目印の行のないファイル（拡散の結果）はメッセージを出し、初期値はそのまま
+        File.WriteAllLines(rep, {"＜＜３次元拡散解析の計算結果＞＞", "t", "x", "解析種類（0:定常、1:非定常）, 0", "-----"})
+        t = Answer(f2)
+        CallPrivate(f2, "Button4_Click")
+        t.Stop()
+        Assert.That(Vinit(3, 1), Iz.EqualTo(1.0F))
+    End Sub
+
+    <Test>
+    Public Sub CoefficientsPastedWithTheButtonAreStored()
+        LoadExample("box_steady.dat")
+        KindFmove = 1 : Kvisc = 1
+        Dim fa As New Diff3DDat1Fa
+        fa.Show()
+        Clipboard.SetText("2.5" & vbTab & "0.1")
+        fa.DataGrid1.CurrentCell = fa.DataGrid1.Item(0, 0)
+        CallPrivate(fa, "Button4_Click")
+        CallPrivate(fa, "Button1_Click")
+        Assert.That(New Single() {Avisc(0), Avisc(1)}, Iz.EqualTo(New Single() {2.5F, 0.1F}))
+    End Sub
+
+    <Test>
+    Public Sub BulkCopyCancelledAfterADeletedRowKeepsTheOtherRows()
+        LoadExample("box_steady.dat")
+        KindFmove = 1
+        NboundPV = 3 : ReDim NrestPV(3), JfixP(3, 4), VfixP(3, 4) : NrestPV(1) = 7 : NrestPV(2) = 8 : NrestPV(3) = 9
+        Dim f2 As New Diff3DDat2F
+        f2.Show()
+        '-1 で消した行は、一括コピーを取り消しても表から除かれ、次の格納で別の行は消えない
+        Enter(f2.DataGrid1, 1, 1, "-1") : Key(f2)
+        Dim t As Timer = Answer(f2)
+        CallPrivate(f2, "Button3_Click")
+        t.Stop()
+        Assert.That(f2.DataGrid1.Rows.Count, Iz.EqualTo(2))
+        CallPrivate(f2, "Button1_Click")
+        Assert.That(NrestPV, Iz.EqualTo(New Integer() {0, 7, 9}))
     End Sub
 
     <Test>
