@@ -141,7 +141,7 @@ Public Class Diff3DCal3 'SOR反復法(ICCG反復法)
 
     '＊＊＊ 境界面への流束条件の設定 ＊＊＊
     Private Sub HeatFluxSet(ByVal istep As Integer)
-        Dim im, ic, ie, ien, isurf As Integer, ip, jp, if1, if2, if3, k, kp, knod, dummy As Integer
+        Dim im, ic, ie, ien, isurf As Integer, ip, jp, if1, if2, if3, k, kp, knod, numg As Integer
         Dim rlx, rsum, djac As Double, pnor As Double
         Dim LocNod(8) As Integer, ChecArray(3) As Double
         Dim nel_nod As Integer
@@ -186,15 +186,15 @@ Public Class Diff3DCal3 'SOR反復法(ICCG反復法)
                         if3 = 1
                 End Select
 
-                dummy = 0
+                numg = 0
                 For ip = 1 To Ngaus
                     ChecArray(if1) = PosGaus(ip)
 
                     For jp = 1 To Ngaus
                         ChecArray(if2) = PosGaus(jp)
-                        dummy = dummy + 1
+                        numg = numg + 1
                         Call ShapeFunc(1, ChecArray(1), ChecArray(2), ChecArray(3))
-                        Call JacobElem2(ie, dummy, djac, LocNod)
+                        Call JacobElem2(ie, numg, djac, LocNod)
                         rsum = 0.0R
                         For ien = 1 To 3
                             ' Column if3 of the adjugate is the cross product of the two Jacobian
@@ -222,7 +222,7 @@ Public Class Diff3DCal3 'SOR反復法(ICCG反復法)
 
     '＊＊＊ 境界面への伝達条件の設定 ＊＊＊
     Private Sub HeatTrans(ByVal istep As Integer)
-        Dim im, ic, ie, ien, isurf, ktemp As Integer, ip, jp, jk, if1, if2, if3, k, kp, kq, knod, inod, jn, dummy As Integer
+        Dim im, ic, ie, ien, isurf, ktemp As Integer, ip, jp, jk, if1, if2, if3, k, kp, kq, knod, inod, jn, numg As Integer
         Dim rlx, rsum, rg, djac As Double, alphaVal, hflux, concAmbVal As Double
         Dim LocNod(8) As Integer, ChecArray(3) As Double, nel_nod As Integer
         If KindElem = 0 Then
@@ -264,15 +264,15 @@ Public Class Diff3DCal3 'SOR反復法(ICCG反復法)
                         if3 = 1
                 End Select
 
-                dummy = 0
+                numg = 0
                 For ip = 1 To Ngaus
                     ChecArray(if1) = PosGaus(ip)
 
                     For jp = 1 To Ngaus
                         ChecArray(if2) = PosGaus(jp)
-                        dummy = dummy + 1
+                        numg = numg + 1
                         Call ShapeFunc(1, ChecArray(1), ChecArray(2), ChecArray(3))
-                        Call JacobElem2(ie, dummy, djac, LocNod) 'Rinv計算
+                        Call JacobElem2(ie, numg, djac, LocNod) 'Rinv計算
                         rsum = 0.0R
                         For ien = 1 To 3
                             ' Same face area factor as in HeatFluxSet; rlx then holds alpha times

@@ -125,7 +125,7 @@ Public Class Diff3DPost
         '
         Dim i As Integer
         Dim KX(6), Nx(6) As Integer
-        Dim burnt As Single
+        Dim xabs As Single
         Dim x As Single
         Dim s, sFy, sFy2 As String
         Dim sPart() As String
@@ -134,7 +134,7 @@ Public Class Diff3DPost
         Dim RoundX As Single = 0.000001
         Dim ZX(6) As Single
         Dim nFile As IO.StreamReader
-        Dim NbeTotal, NbbTotal As Integer
+        Dim ncyc, idcyc As Integer
         '
         s = ""
         ZX(1) = 0.0
@@ -160,10 +160,10 @@ Public Class Diff3DPost
                 ' time 0: Ncycle / Idcycle rounded up.
                 s = nFile.ReadLine()
                 sPart = s.Split(","c)
-                NbeTotal = CInt(sPart(1))
-                NbbTotal = CInt(sPart(3))
-                Nout = NbeTotal \ NbbTotal
-                If (NbeTotal Mod NbbTotal > 0) Then
+                ncyc = CInt(sPart(1))
+                idcyc = CInt(sPart(3))
+                Nout = ncyc \ idcyc
+                If (ncyc Mod idcyc > 0) Then
                     Nout = Nout + 1
                 End If
             End If
@@ -211,14 +211,14 @@ Public Class Diff3DPost
             For i = 1 To 7
                 s = nFile.ReadLine()
                 sPart = s.Split(","c)
-                burnt = Math.Abs(CSng(sPart(1)))
+                xabs = Math.Abs(CSng(sPart(1)))
                 If (i <= 3) Then
-                    If (burnt > ZX(1)) Then
-                        ZX(1) = burnt
+                    If (xabs > ZX(1)) Then
+                        ZX(1) = xabs
                     End If
                 Else
                     ' For i = 4 this fills ZX(2), and for i = 7 it fills ZX(5).
-                    ZX(i - 2) = burnt
+                    ZX(i - 2) = xabs
                 End If
             Next
 
@@ -249,8 +249,8 @@ Public Class Diff3DPost
         s = nFile.ReadLine()
         s = nFile.ReadLine()
         sPart = s.Split(","c)
-        burnt = Math.Abs(CSng(sPart(1)))
-        ZX(6) = burnt
+        xabs = Math.Abs(CSng(sPart(1)))
+        ZX(6) = xabs
         nFile.Close()
         '
         For i = 1 To 6
