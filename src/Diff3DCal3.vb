@@ -670,7 +670,7 @@ LINE2100:
         If control > FW Then
             ' Rounds the need up to a tenth of a GB: 2.5e9 gives Int(25)+1 = 26, shown as 2.6.
             control = (Int(control / (100000 * 1000)) + 1) / 10
-            text1 = "変数の数が大き過ぎるため、配列変数のメモリーが足りません！" & Chr(13) & Chr(10) & "反復法で必要な空きメモリー容量は約" & Str(control) & "ＧＢです。"
+            text1 = "変数の数が大き過ぎるため、配列変数のメモリーが足りません！" & vbCrLf & "反復法で必要な空きメモリー容量は約" & Str(control) & "ＧＢです。"
             MsgBox(text1, , "メモリー不足")
             SwK.Close()
             End

@@ -120,17 +120,16 @@ Public Class Diff3DDat1F
         SpecSet()
         Diff3DCom.KStage = 0
 
-        Dim FL3DDat1Fa As New Diff3DDat1Fa
-        FL3DDat1Fa.Show()
+        Dim Dat1Fa As New Diff3DDat1Fa
+        Dat1Fa.Show()
         Me.Close()
 
     End Sub
 
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
 
-        Dim FL3DDat0 As New Diff3DDat0
-        FL3DDat0.Show()
-        Me.Close()
+        Dim Dat0 As New Diff3DDat0
+        Dat0.Show()
         Me.Close()
 
     End Sub

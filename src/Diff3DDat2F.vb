@@ -986,9 +986,8 @@ Public Class Diff3DDat2F
                 Loop While nprow > 0
             End If
             ' kind 0 reads initial values into Vinit.
-            Dim kdata As Integer = 0
             Try
-                Call CfileInputU(fx, kdata, ntimeb, ntimex)
+                Call CfileInputU(fx, 0, ntimeb, ntimex)
             Catch
                 ' Values read before the fault are put back from the table as it is shown.
                 Call VinitStore()

@@ -227,7 +227,7 @@ Public Class Diff3DPos1
     End Sub
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         Dim b As String = ""
-        Dim a, c As Integer
+        Dim c As Integer
         VdispMin = Val(TextBox1.Text)
         VdispMax = Val(TextBox2.Text)
         NDisp = CInt(Val(TextBox3.Text))
@@ -266,7 +266,7 @@ Public Class Diff3DPos1
             End If
 
             If c > 0 Then
-                a = MsgBox(b, vbOKOnly, "入力エラー")
+                MsgBox(b, vbOKOnly, "入力エラー")
                 Exit Sub
             End If
 
@@ -293,7 +293,7 @@ Public Class Diff3DPos1
 
     Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
 
-        Dim a As Integer = MsgBox(Res, vbOKOnly, "最低・最高濃度データ")
+        MsgBox(Res, vbOKOnly, "最低・最高濃度データ")
     End Sub
 
     Private Sub TextBox4_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles TextBox4.KeyPress
@@ -339,7 +339,7 @@ Public Class Diff3DPos1
             End If
 
             If b > 0 Then
-                aa = MsgBox(c, vbOKOnly, "入力エラー")
+                MsgBox(c, vbOKOnly, "入力エラー")
             End If
         End If
     End Sub
@@ -374,7 +374,7 @@ Public Class Diff3DPos1
             End If
 
             If b > 0 Then
-                aa = MsgBox(c, vbOKOnly, "入力エラー")
+                MsgBox(c, vbOKOnly, "入力エラー")
             End If
         End If
 
@@ -459,7 +459,7 @@ Public Class Diff3DPos1
         Dim conc1, conc2 As Single
         Call CfileInputU(Fy, conc1, conc2)
         If Mstat = 0 And KindPost = 1 Then
-            Dim a As Integer = MsgBox("定常解析ではスライドショーを実行できません！", vbOKOnly, "データエラー")
+            MsgBox("定常解析ではスライドショーを実行できません！", vbOKOnly, "データエラー")
             Me.Close()
         End If
         Dim s As String = Str(conc1) + "～" + Str(conc2)
